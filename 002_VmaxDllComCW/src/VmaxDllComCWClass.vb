@@ -393,7 +393,7 @@ Public Class VmaxDllComCWClass
             tmpDim = Space(200)
             iFieldCounter = GetMessageField(tmpDim, lFieldLength, 3)
             If lFieldLength > 0 Then
-                s_StatusBit = tmpDim
+                s_StatusBit = Mid(tmpDim, 1, lFieldLength)
             Else
                 s_StatusBit = "0"
             End If
