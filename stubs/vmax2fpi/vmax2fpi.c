@@ -8,6 +8,9 @@
  *   VMAX2FPI_LOG      the wire: "OPEN <port> <baud>" and each frame sent, its fields joined by '|'.
  *   VMAX2FPI_REGISTRY the registry: one key a line.
  * Text arrives as UTF-8 and lengths count characters, as the callers' Len does.
+ * Mono copies a string argument back after the call, reading one byte for each character it had,
+ * so AddMessageField and CharSubstitution write their text back one byte a character, in its
+ * plain form, where Windows would send it in the ANSI code page untouched.
  */
 #define _GNU_SOURCE
 #include <stdint.h>
@@ -34,6 +37,36 @@ static size_t utf8_bytes(const char *s, uint32_t chars)
         for (n++; (s[n] & 0xC0) == 0x80; n++)
             ;
     return n;
+}
+
+/* Unicode code point of the UTF-8 character at s. */
+static uint32_t code_point(const char *s, size_t bytes)
+{
+    uint32_t c = (unsigned char)s[0];
+    if (bytes > 1)
+        c &= 0x3F >> (bytes - 1);
+    for (size_t i = 1; i < bytes; i++)
+        c = (c << 6) | (s[i] & 0x3F);
+    return c;
+}
+
+/* The plain letter of a Latin-1 character, '?' for any other. */
+static char plain_letter(uint32_t c)
+{
+    static const char plain[] = "AAAAAA?CEEEEIIII?NOOOOO?OUUUUY??aaaaaa?ceeeeiiii?nooooo?ouuuuy?y";
+    return c >= 0xC0 && c <= 0xFF ? plain[c - 0xC0] : '?';
+}
+
+/* Writes the first chars characters of s back one byte a character, ASCII as it is, and moves
+ * the rest of s up behind them. */
+static void write_back(char *s, uint32_t chars)
+{
+    size_t i = 0, o = 0, bytes;
+    for (; s[i] && chars--; i += bytes) {
+        uint32_t c = code_point(s + i, bytes = utf8_bytes(s + i, 1));
+        s[o++] = c < 0x80 ? (char)c : plain_letter(c);
+    }
+    memmove(s + o, s + i, strlen(s + i) + 1);
 }
 
 static void log_line(const char *text)
@@ -72,7 +105,7 @@ void PurgeMessage(void)
     frame_fields = 0;
 }
 
-uint32_t AddMessageField(const char *field, uint32_t len)
+uint32_t AddMessageField(char *field, uint32_t len)
 {
     size_t n = utf8_bytes(field, len);
     if (frame_len + n + 2 > frame_cap) {
@@ -84,6 +117,7 @@ uint32_t AddMessageField(const char *field, uint32_t len)
     memcpy(frame + frame_len, field, n);
     frame_len += n;
     frame[frame_len] = 0;
+    write_back(field, len);
     return frame_fields;
 }
 
@@ -161,26 +195,15 @@ int32_t CheckRegistryKeyExistance(const char *key)
     return found;
 }
 
-/* Unicode code point of the UTF-8 character at s. */
-static uint32_t code_point(const char *s, size_t bytes)
+/* Writes one character into out for each character of in, never past out, then writes in back. */
+void CharSubstitution(char *in, char *out)
 {
-    uint32_t c = (unsigned char)s[0];
-    if (bytes > 1)
-        c &= 0x3F >> (bytes - 1);
-    for (size_t i = 1; i < bytes; i++)
-        c = (c << 6) | (s[i] & 0x3F);
-    return c;
-}
-
-/* Writes one character into out for each character of in, never past out. */
-void CharSubstitution(const char *in, char *out)
-{
-    static const char plain[] = "AAAAAA?CEEEEIIII?NOOOOO?OUUUUY??aaaaaa?ceeeeiiii?nooooo?ouuuuy?y";
-    size_t size = strlen(out), o = 0, bytes;
-    for (; *in && o < size; in += bytes) {
-        uint32_t c = code_point(in, bytes = utf8_bytes(in, 1));
-        out[o++] = c >= 0x20 && c < 0x7F ? (char)c : c >= 0xC0 && c <= 0xFF ? plain[c - 0xC0] : '?';
+    size_t size = strlen(out), o = 0, i = 0, bytes;
+    for (; in[i] && o < size; i += bytes) {
+        uint32_t c = code_point(in + i, bytes = utf8_bytes(in + i, 1));
+        out[o++] = c >= 0x20 && c < 0x7F ? (char)c : plain_letter(c);
     }
+    write_back(in, UINT32_MAX);
 }
 
 /* Fletcher-16 over the first len characters of field, then the characters of parm. */
