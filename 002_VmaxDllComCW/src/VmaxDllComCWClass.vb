@@ -743,11 +743,10 @@ Public Class VmaxDllComCWClass
 
                 retValue = SendSerialMessage()
 
-                ' Unlike the other methods, these loops wait until the state is exactly IDLE
-                ' rather than merely not PORT_BUSY. Any other state keeps them spinning.
+                ' As in the other methods, these loops wait until the DLL leaves PORT_BUSY.
                 Do
                     SetFiscalData = GetCommunicationState()
-                Loop While SetFiscalData <> IDLE
+                Loop While SetFiscalData = PORT_BUSY
 
                 ' Any nonzero code here skips the two follow-up frames and is returned as is.
                 SetFiscalData = GetLastCommError()
@@ -766,7 +765,7 @@ Public Class VmaxDllComCWClass
                     retValue = SendSerialMessage()
                     Do
                         SetFiscalData = GetCommunicationState()
-                    Loop While SetFiscalData <> IDLE
+                    Loop While SetFiscalData = PORT_BUSY
 
                     PurgeMessage()
                     tmpString = New String("."c, 1)
@@ -774,7 +773,7 @@ Public Class VmaxDllComCWClass
                     retValue = SendSerialMessage()
                     Do
                         SetFiscalData = GetCommunicationState()
-                    Loop While SetFiscalData <> IDLE
+                    Loop While SetFiscalData = PORT_BUSY
 
                     SetFiscalData = GetLastCommError()
                 End If

@@ -141,9 +141,10 @@ uint32_t SendSerialMessage(void)
     return last_error;
 }
 
+/* The state the exchange settled on: IDLE after a success, else its error code. */
 uint32_t GetCommunicationState(void)
 {
-    return IDLE;
+    return last_error == SUCCESS ? IDLE : last_error;
 }
 
 uint32_t GetLastCommError(void)
