@@ -1,6 +1,4 @@
 using System;
-using System.Text;
-using System.IO.Ports;
 using System.Runtime.InteropServices;
 
 namespace FiscalCLRenlalorDLL
@@ -79,9 +77,6 @@ namespace FiscalCLRenlalorDLL
         /// </summary>
         public void LoadArray(byte[] buf, int offset)
         {
-            uint aux32 = 0;
-            double aux64 = 0;
-
             OpenDocTipoDocumento = buf[offset];
             // Buyer name is copied raw as 101 bytes, so any padding or terminator bytes stay in
             // the array; byte 0 is the document type.
@@ -91,113 +86,67 @@ namespace FiscalCLRenlalorDLL
             Array.Copy(buf, 102 + offset, OpenDocRucComprador, 0, OpenDocRucComprador.Length);
             // Multi-byte values go through BitConverter, which follows the host byte order, so
             // this layout matches the printer only on a little-endian host.
-            aux32 = BitConverter.ToUInt32(buf, 124 + offset);
-            OpenDocNumeroFacturaReferencia = aux32;
-            aux32 = BitConverter.ToUInt32(buf, 128 + offset);
+            OpenDocNumeroFacturaReferencia = BitConverter.ToUInt32(buf, 124 + offset);
             // Dates arrive as a packed 32-bit value and are turned into a DateTime by
             // TacoFechaConvert, once per date field.
-            OpenDocFechaFacturaReferencia = RenlalorUtiles.TacoFechaConvert(aux32);
+            OpenDocFechaFacturaReferencia = RenlalorUtiles.TacoFechaConvert(BitConverter.ToUInt32(buf, 128 + offset));
             // The 14-byte serial runs from 132 to 145.
             Array.Copy(buf, 132 + offset, OpenDocSerialFiscalReferencia, 0, OpenDocSerialFiscalReferencia.Length);
-            string test = System.Text.Encoding.ASCII.GetString(OpenDocSerialFiscalReferencia);
-            // Bytes 146-147 are read as a 16-bit value and then overwritten by the next read, so
-            // no field takes them.
-            aux32 = BitConverter.ToUInt16(buf, 146 + offset);
-            aux32 = BitConverter.ToUInt32(buf, 148 + offset);
-            OpenDocFechaDocuemento = RenlalorUtiles.TacoFechaConvert(aux32);
-            aux32 = BitConverter.ToUInt32(buf, 152 + offset);
-            OpenDocNumerodocumento = aux32;
-            aux32 = BitConverter.ToUInt32(buf, 156 + offset);
-            DocVarsNumeroDocumento = aux32;
-            aux32 = BitConverter.ToUInt32(buf, 160 + offset);
-            DocVarsFechaDocumento = RenlalorUtiles.TacoFechaConvert(aux32);
-            aux32 = BitConverter.ToUInt32(buf, 164 + offset);
-            DocVarsNumeroItemsDocumento = aux32;
+            // Bytes 146-147 are not read, so no field takes them.
+            OpenDocFechaDocuemento = RenlalorUtiles.TacoFechaConvert(BitConverter.ToUInt32(buf, 148 + offset));
+            OpenDocNumerodocumento = BitConverter.ToUInt32(buf, 152 + offset);
+            DocVarsNumeroDocumento = BitConverter.ToUInt32(buf, 156 + offset);
+            DocVarsFechaDocumento = RenlalorUtiles.TacoFechaConvert(BitConverter.ToUInt32(buf, 160 + offset));
+            DocVarsNumeroItemsDocumento = BitConverter.ToUInt32(buf, 164 + offset);
             // Bytes 169-175 are skipped so the doubles that follow start at 176, a multiple of 8
             // from offset.
             FormaPago = buf[168 + offset];
-            aux64 = BitConverter.ToDouble(buf, 176 + offset);
-            ValorPago = aux64;
-            aux64 = BitConverter.ToDouble(buf, 184 + offset);
-            SalgoPago = aux64;
-            aux64 = BitConverter.ToDouble(buf, 192 + offset);
-            DiscPorc = aux64;
-            aux64 = BitConverter.ToDouble(buf, 200 + offset);
-            DiscValue = aux64;
-            aux64 = BitConverter.ToDouble(buf, 208 + offset);
-            ResDocSubtotalDocumento = aux64;
-            aux64 = BitConverter.ToDouble(buf, 216 + offset);
-            ResDocTotalGeneralDocumento = aux64;
-            aux64 = BitConverter.ToDouble(buf, 224 + offset);
-            TotalDescuentoDocumento = aux64;
+            ValorPago = BitConverter.ToDouble(buf, 176 + offset);
+            SalgoPago = BitConverter.ToDouble(buf, 184 + offset);
+            DiscPorc = BitConverter.ToDouble(buf, 192 + offset);
+            DiscValue = BitConverter.ToDouble(buf, 200 + offset);
+            ResDocSubtotalDocumento = BitConverter.ToDouble(buf, 208 + offset);
+            ResDocTotalGeneralDocumento = BitConverter.ToDouble(buf, 216 + offset);
+            TotalDescuentoDocumento = BitConverter.ToDouble(buf, 224 + offset);
 
             // The exempt total and four rate bands sit at 232-271, eight bytes each.
-            aux64 = BitConverter.ToDouble(buf, 232 + offset);
-            TaxStructTotalExcento = aux64;
-            aux64 = BitConverter.ToDouble(buf, 240 + offset);
-            TaxStruct_7 = aux64;
-            aux64 = BitConverter.ToDouble(buf, 248 + offset);
-            TaxStruct_10 = aux64;
-            aux64 = BitConverter.ToDouble(buf, 256 + offset);
-            TaxStruct_15 = aux64;
-            aux64 = BitConverter.ToDouble(buf, 264 + offset);
-            TaxStruct_x = aux64;
+            TaxStructTotalExcento = BitConverter.ToDouble(buf, 232 + offset);
+            TaxStruct_7 = BitConverter.ToDouble(buf, 240 + offset);
+            TaxStruct_10 = BitConverter.ToDouble(buf, 248 + offset);
+            TaxStruct_15 = BitConverter.ToDouble(buf, 256 + offset);
+            TaxStruct_x = BitConverter.ToDouble(buf, 264 + offset);
 
             // Ten payment totals fill 272-351 as consecutive doubles, in the same method order as
             // the ten counts at 352-391; keep both lists in step when adding a method.
-            aux64 = BitConverter.ToDouble(buf, 272 + offset);
-            TotalPagosEfectivo = aux64;
-            aux64 = BitConverter.ToDouble(buf, 280 + offset);
-            TotalPagosTDebito = aux64;
-            aux64 = BitConverter.ToDouble(buf, 288 + offset);
-            TotalPagosTCredito = aux64;
-            aux64 = BitConverter.ToDouble(buf, 296 + offset);
-            TotalPagosCheque = aux64;
-            aux64 = BitConverter.ToDouble(buf, 304 + offset);
-            TotalPagosClubes = aux64;
-            aux64 = BitConverter.ToDouble(buf, 312 + offset);
-            TotalPagoBonos = aux64;
-            aux64 = BitConverter.ToDouble(buf, 320 + offset);
-            TotalPagoCertificados = aux64;
-            aux64 = BitConverter.ToDouble(buf, 328 + offset);
-            TotalPagosNCredito = aux64;
-            aux64 = BitConverter.ToDouble(buf, 336 + offset);
-            TotalPagosOtros2 = aux64;
-            aux64 = BitConverter.ToDouble(buf, 344 + offset);
-            TotalPagosOtros3 = aux64;
+            TotalPagosEfectivo = BitConverter.ToDouble(buf, 272 + offset);
+            TotalPagosTDebito = BitConverter.ToDouble(buf, 280 + offset);
+            TotalPagosTCredito = BitConverter.ToDouble(buf, 288 + offset);
+            TotalPagosCheque = BitConverter.ToDouble(buf, 296 + offset);
+            TotalPagosClubes = BitConverter.ToDouble(buf, 304 + offset);
+            TotalPagoBonos = BitConverter.ToDouble(buf, 312 + offset);
+            TotalPagoCertificados = BitConverter.ToDouble(buf, 320 + offset);
+            TotalPagosNCredito = BitConverter.ToDouble(buf, 328 + offset);
+            TotalPagosOtros2 = BitConverter.ToDouble(buf, 336 + offset);
+            TotalPagosOtros3 = BitConverter.ToDouble(buf, 344 + offset);
 
             // Counts are 4 bytes each, so the tenth count ends at 391 and the per-rate totals
             // start at 392 without a gap.
-            aux32 = BitConverter.ToUInt32(buf, 352 + offset);
-            NumPagosEfectivo = aux32;
-            aux32 = BitConverter.ToUInt32(buf, 356 + offset);
-            NumPagosTDebito = aux32;
-            aux32 = BitConverter.ToUInt32(buf, 360 + offset);
-            NumPagosTCredito = aux32;
-            aux32 = BitConverter.ToUInt32(buf, 364 + offset);
-            NumPagosCheque = aux32;
-            aux32 = BitConverter.ToUInt32(buf, 368 + offset);
-            NumPagosClubes = aux32;
-            aux32 = BitConverter.ToUInt32(buf, 372 + offset);
-            NumPagosBonos = aux32;
-            aux32 = BitConverter.ToUInt32(buf, 376 + offset);
-            NumPagosCertificados = aux32;
-            aux32 = BitConverter.ToUInt32(buf, 380 + offset);
-            NumPagosNCredito = aux32;
-            aux32 = BitConverter.ToUInt32(buf, 384 + offset);
-            NumPagosOtros2 = aux32;
-            aux32 = BitConverter.ToUInt32(buf, 388 + offset);
-            NumPagosOtros3 = aux32;
+            NumPagosEfectivo = BitConverter.ToUInt32(buf, 352 + offset);
+            NumPagosTDebito = BitConverter.ToUInt32(buf, 356 + offset);
+            NumPagosTCredito = BitConverter.ToUInt32(buf, 360 + offset);
+            NumPagosCheque = BitConverter.ToUInt32(buf, 364 + offset);
+            NumPagosClubes = BitConverter.ToUInt32(buf, 368 + offset);
+            NumPagosBonos = BitConverter.ToUInt32(buf, 372 + offset);
+            NumPagosCertificados = BitConverter.ToUInt32(buf, 376 + offset);
+            NumPagosNCredito = BitConverter.ToUInt32(buf, 380 + offset);
+            NumPagosOtros2 = BitConverter.ToUInt32(buf, 384 + offset);
+            NumPagosOtros3 = BitConverter.ToUInt32(buf, 388 + offset);
 
             // Four more doubles at 392-423 close the record, giving the 424-byte span.
-            aux64 = BitConverter.ToDouble(buf, 392 + offset);
-            Total7PorCiento = aux64;
-            aux64 = BitConverter.ToDouble(buf, 400 + offset);
-            Total10PorCiento = aux64;
-            aux64 = BitConverter.ToDouble(buf, 408 + offset);
-            Total15PorCiento = aux64;
-            aux64 = BitConverter.ToDouble(buf, 416 + offset);
-            TotalXPorCiento = aux64;
+            Total7PorCiento = BitConverter.ToDouble(buf, 392 + offset);
+            Total10PorCiento = BitConverter.ToDouble(buf, 400 + offset);
+            Total15PorCiento = BitConverter.ToDouble(buf, 408 + offset);
+            TotalXPorCiento = BitConverter.ToDouble(buf, 416 + offset);
         }
 
     }
