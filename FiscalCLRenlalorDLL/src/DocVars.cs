@@ -15,7 +15,7 @@ namespace FiscalCLRenlalorDLL
         private uint OpenDocNumeroFacturaReferencia;
         private byte[] OpenDocSerialFiscalReferencia = new byte[14];
         public DateTime OpenDocFechaFacturaReferencia;
-        private DateTime OpenDocFechaDocuemento;
+        private DateTime OpenDocFechaDocumento;
         private uint OpenDocNumerodocumento;
 
         private uint DocVarsNumeroDocumento;
@@ -23,7 +23,7 @@ namespace FiscalCLRenlalorDLL
         private uint DocVarsNumeroItemsDocumento;
         private byte FormaPago;
         private double ValorPago;
-        private double SalgoPago;
+        private double SaldoPago;
         private double DiscPorc;
         private double DiscValue;
         private double ResDocSubtotalDocumento;
@@ -93,7 +93,7 @@ namespace FiscalCLRenlalorDLL
             // The 14-byte serial runs from 132 to 145.
             Array.Copy(buf, 132 + offset, OpenDocSerialFiscalReferencia, 0, OpenDocSerialFiscalReferencia.Length);
             // Bytes 146-147 are not read, so no field takes them.
-            OpenDocFechaDocuemento = RenlalorUtiles.TacoFechaConvert(BitConverter.ToUInt32(buf, 148 + offset));
+            OpenDocFechaDocumento = RenlalorUtiles.TacoFechaConvert(BitConverter.ToUInt32(buf, 148 + offset));
             OpenDocNumerodocumento = BitConverter.ToUInt32(buf, 152 + offset);
             DocVarsNumeroDocumento = BitConverter.ToUInt32(buf, 156 + offset);
             DocVarsFechaDocumento = RenlalorUtiles.TacoFechaConvert(BitConverter.ToUInt32(buf, 160 + offset));
@@ -102,7 +102,7 @@ namespace FiscalCLRenlalorDLL
             // from offset.
             FormaPago = buf[168 + offset];
             ValorPago = BitConverter.ToDouble(buf, 176 + offset);
-            SalgoPago = BitConverter.ToDouble(buf, 184 + offset);
+            SaldoPago = BitConverter.ToDouble(buf, 184 + offset);
             DiscPorc = BitConverter.ToDouble(buf, 192 + offset);
             DiscValue = BitConverter.ToDouble(buf, 200 + offset);
             ResDocSubtotalDocumento = BitConverter.ToDouble(buf, 208 + offset);
