@@ -347,7 +347,6 @@ Public Class VmaxDllComCWClass
     Public Function GetFiscalStatus() As UInt32
         Dim tmpString As String
         Dim tmpDim As String
-        Dim retValue As UInt32
         Dim lFieldLength As UInt32
         Dim iFieldCounter As UInt32
 
@@ -356,7 +355,7 @@ Public Class VmaxDllComCWClass
         ' a single space.
         tmpString = " "
         iFieldCounter = AddMessageField(tmpString, Len(tmpString))
-        retValue = SendSerialMessage()
+        SendSerialMessage()
 
         ' This loop busy-waits, without sleeping, until the DLL leaves PORT_BUSY. The calling
         ' thread is blocked for the whole exchange.
@@ -412,7 +411,6 @@ Public Class VmaxDllComCWClass
     Public Function GetControlProgramFeatures() As UInt32
         Dim tmpString As String
         Dim tmpDim As String
-        Dim retValue As UInt32
         Dim lFieldLength As UInt32
         Dim iFieldCounter As UInt32
 
@@ -421,7 +419,7 @@ Public Class VmaxDllComCWClass
         ' s_LeftOverSD.
         tmpString = New String("!"c, 1)
         iFieldCounter = AddMessageField(tmpString, Len(tmpString))
-        retValue = SendSerialMessage()
+        SendSerialMessage()
 
         Do
             iFieldCounter = GetCommunicationState()
@@ -526,7 +524,6 @@ Public Class VmaxDllComCWClass
     Public Function GetSerializationData() As UInt32
         Dim tmpString As String
         Dim tmpDim As String
-        Dim retValue As UInt32
         Dim lFieldLength As UInt32
         Dim iFieldCounter As UInt32
 
@@ -534,7 +531,7 @@ Public Class VmaxDllComCWClass
         ' Chr(34) is the double-quote character, which serves as the command byte for this query.
         tmpString = New String(Chr(34), 1)
         iFieldCounter = AddMessageField(tmpString, Len(tmpString))
-        retValue = SendSerialMessage()
+        SendSerialMessage()
 
         Do
             iFieldCounter = GetCommunicationState()
@@ -590,7 +587,6 @@ Public Class VmaxDllComCWClass
         ' The parameters shadow the public s_Date and s_Time fields, so setting the clock does not
         ' update them; only GetDateAndTime does.
         Dim tmpString As String
-        Dim retValue As UInt32
         Dim iFieldCounter As UInt32
 
         PurgeMessage()
@@ -600,7 +596,7 @@ Public Class VmaxDllComCWClass
         ' therefore pass an 8-character date and a 6-character time.
         iFieldCounter = AddMessageField(s_Date, 8)
         iFieldCounter = AddMessageField(s_Time, 6)
-        retValue = SendSerialMessage()
+        SendSerialMessage()
 
         Do
             iFieldCounter = GetCommunicationState()
@@ -618,7 +614,6 @@ Public Class VmaxDllComCWClass
     Public Function GetDateAndTime() As UInt32
         Dim tmpString As String
         Dim tmpDim As String
-        Dim retValue As UInt32
         Dim lFieldLength As UInt32
         Dim iFieldCounter As UInt32
 
@@ -626,7 +621,7 @@ Public Class VmaxDllComCWClass
         ' Reply field 1 is the date and field 2 the time, each cut to its reported length.
         tmpString = New String("$"c, 1)
         iFieldCounter = AddMessageField(tmpString, Len(tmpString))
-        retValue = SendSerialMessage()
+        SendSerialMessage()
 
         Do
             iFieldCounter = GetCommunicationState()
@@ -671,7 +666,6 @@ Public Class VmaxDllComCWClass
         ' read.
         Dim tmpString As String
         Dim tmpDim As String
-        Dim retValue As UInt32
         Dim checksum As UInt16
         Dim checksumdefault As String
 
@@ -741,7 +735,7 @@ Public Class VmaxDllComCWClass
                 checksumdefault = Mid("00000", 1, checksum) + tmpDim
                 SetFiscalData = AddMessageField(checksumdefault, (Len(checksumdefault)))
 
-                retValue = SendSerialMessage()
+                SendSerialMessage()
 
                 ' As in the other methods, these loops wait until the DLL leaves PORT_BUSY.
                 Do
@@ -762,7 +756,7 @@ Public Class VmaxDllComCWClass
                     SetFiscalData = AddMessageField(tmpString, 1)
                     ' The error of the "+" frame is never read. Only the result of the "." frame,
                     ' taken by the GetLastCommError below, is returned.
-                    retValue = SendSerialMessage()
+                    SendSerialMessage()
                     Do
                         SetFiscalData = GetCommunicationState()
                     Loop While SetFiscalData = PORT_BUSY
@@ -770,7 +764,7 @@ Public Class VmaxDllComCWClass
                     PurgeMessage()
                     tmpString = New String("."c, 1)
                     SetFiscalData = AddMessageField(tmpString, 1)
-                    retValue = SendSerialMessage()
+                    SendSerialMessage()
                     Do
                         SetFiscalData = GetCommunicationState()
                     Loop While SetFiscalData = PORT_BUSY
@@ -791,7 +785,6 @@ Public Class VmaxDllComCWClass
     Public Function GetFiscalData() As UInt32
         Dim tmpString As String
         Dim tmpDim As String
-        Dim retValue As UInt32
         Dim lFieldLength As UInt32
         Dim iFieldCounter As UInt32
 
@@ -800,7 +793,7 @@ Public Class VmaxDllComCWClass
         ' tax values are kept as strings, not parsed.
         tmpString = New String("&"c, 1)
         iFieldCounter = AddMessageField(tmpString, Len(tmpString))
-        retValue = SendSerialMessage()
+        SendSerialMessage()
 
         Do
             iFieldCounter = GetCommunicationState()
@@ -942,13 +935,12 @@ Public Class VmaxDllComCWClass
     '-----------------------------------------------------
     Public Function PrinterMechanismDiagnostics() As UInt32
         Dim tmpString As String
-        Dim retValue As UInt32
         Dim iFieldCounter As UInt32
 
         PurgeMessage()
         tmpString = New String("/"c, 1)
         iFieldCounter = AddMessageField(tmpString, Len(tmpString))
-        retValue = SendSerialMessage()
+        SendSerialMessage()
 
         Do
             iFieldCounter = GetCommunicationState()
@@ -965,13 +957,12 @@ Public Class VmaxDllComCWClass
     '-----------------------------------------------------
     Public Function LineFeed() As UInt32
         Dim tmpString As String
-        Dim retValue As UInt32
         Dim iFieldCounter As UInt32
 
         PurgeMessage()
         tmpString = New String("0"c, 1)
         iFieldCounter = AddMessageField(tmpString, Len(tmpString))
-        retValue = SendSerialMessage()
+        SendSerialMessage()
 
         Do
             iFieldCounter = GetCommunicationState()
@@ -988,7 +979,6 @@ Public Class VmaxDllComCWClass
     Public Function OpenDrawer(ByVal i_DK As UInt16) As UInt32
         Dim tmpString As String
         Dim i_dk_as_str As String
-        Dim retValue As UInt32
         Dim iFieldCounter As UInt32
 
         PurgeMessage()
@@ -1001,7 +991,7 @@ Public Class VmaxDllComCWClass
             i_dk_as_str = "1"
         End If
         iFieldCounter = AddMessageField(i_dk_as_str, 1)
-        retValue = SendSerialMessage()
+        SendSerialMessage()
 
         Do
             iFieldCounter = GetCommunicationState()
@@ -1018,14 +1008,13 @@ Public Class VmaxDllComCWClass
     Public Function GetPrinterStatus() As UInt32
         Dim tmpString As String
         Dim tmpDim As String
-        Dim retValue As UInt32
         Dim lFieldLength As UInt32
         Dim iFieldCounter As UInt32
 
         PurgeMessage()
         tmpString = New String("?"c, 1)
         iFieldCounter = AddMessageField(tmpString, Len(tmpString))
-        retValue = SendSerialMessage()
+        SendSerialMessage()
 
         Do
             iFieldCounter = GetCommunicationState()
@@ -1063,7 +1052,6 @@ Public Class VmaxDllComCWClass
         Dim tmpString As String
         Dim tmpDim As String
         Dim lFieldLength As UInt32
-        Dim retValue As UInt32
         Dim iFieldCounter As UInt32
 
         PurgeMessage()
@@ -1092,7 +1080,7 @@ Public Class VmaxDllComCWClass
 
         iFieldCounter = AddMessageField(s_Logo, Len(s_Logo))
 
-        retValue = SendSerialMessage()
+        SendSerialMessage()
 
         Do
             iFieldCounter = GetCommunicationState()
@@ -1127,7 +1115,6 @@ Public Class VmaxDllComCWClass
 
         Dim tmpString As String
         Dim tmpDim As String
-        Dim retValue As UInt32
         Dim lFieldLength As UInt32
         Dim iFieldCounter As UInt32
         Dim s_Type As String
@@ -1170,7 +1157,7 @@ Public Class VmaxDllComCWClass
         tmpString = l_DiscountOrSurcharge_Percent
         iFieldCounter = AddMessageField(tmpString, Len(CStr(l_DiscountOrSurcharge_Percent)))
 
-        retValue = SendSerialMessage()
+        SendSerialMessage()
 
         Do
             iFieldCounter = GetCommunicationState()
@@ -1201,7 +1188,6 @@ Public Class VmaxDllComCWClass
     Public Function SubtotalFD(ByVal i_Type As UInt16) As UInt32
         Dim tmpString As String
         Dim tmpDim As String
-        Dim retValue As UInt32
         Dim lFieldLength As UInt32
         Dim iFieldCounter As UInt32
 
@@ -1213,7 +1199,7 @@ Public Class VmaxDllComCWClass
         tmpString = i_Type
         iFieldCounter = AddMessageField(tmpString, 1)
 
-        retValue = SendSerialMessage()
+        SendSerialMessage()
 
         Do
             iFieldCounter = GetCommunicationState()
@@ -1422,7 +1408,6 @@ Public Class VmaxDllComCWClass
     Public Function DiscountFD(ByVal s_Description As String, ByVal l_Amount As UInt32, ByVal l_Percent As UInt32) As UInt32
         Dim tmpString As String
         Dim tmpDim As String
-        Dim retValue As UInt32
         Dim lFieldLength As UInt32
         Dim iFieldCounter As UInt32
 
@@ -1441,7 +1426,7 @@ Public Class VmaxDllComCWClass
         tmpString = l_Percent
         iFieldCounter = AddMessageField(tmpString, Len(CStr(l_Percent)))
 
-        retValue = SendSerialMessage()
+        SendSerialMessage()
 
         Do
             iFieldCounter = GetCommunicationState()
@@ -1472,7 +1457,6 @@ Public Class VmaxDllComCWClass
     Public Function SurchargeFD(ByVal s_Description As String, ByVal l_Amount As UInt32, ByVal l_Percent As UInt32) As UInt32
         Dim tmpString As String
         Dim tmpDim As String
-        Dim retValue As UInt32
         Dim lFieldLength As UInt32
         Dim iFieldCounter As UInt32
 
@@ -1489,7 +1473,7 @@ Public Class VmaxDllComCWClass
         tmpString = l_Percent
         iFieldCounter = AddMessageField(tmpString, Len(CStr(l_Percent)))
 
-        retValue = SendSerialMessage()
+        SendSerialMessage()
 
         Do
             iFieldCounter = GetCommunicationState()
@@ -1519,7 +1503,6 @@ Public Class VmaxDllComCWClass
     Public Function ServiceChargeFD(ByVal s_Description As String, ByVal l_Amount As UInt32, ByVal l_Percent As UInt32) As UInt32
         Dim tmpString As String
         Dim tmpDim As String
-        Dim retValue As UInt32
         Dim lFieldLength As UInt32
         Dim iFieldCounter As UInt32
 
@@ -1536,7 +1519,7 @@ Public Class VmaxDllComCWClass
         tmpString = l_Percent
         iFieldCounter = AddMessageField(tmpString, Len(CStr(l_Percent)))
 
-        retValue = SendSerialMessage()
+        SendSerialMessage()
 
         Do
             iFieldCounter = GetCommunicationState()
@@ -1566,7 +1549,6 @@ Public Class VmaxDllComCWClass
     Public Function PaymentFD(ByVal i_Type As UInt16, ByVal i_PaymentMethod As UInt16, ByVal s_Description As String, ByVal l_Amount As UInt32) As UInt32
         Dim tmpString As String
         Dim tmpDim As String
-        Dim retValue As UInt32
         Dim lFieldLength As UInt32
         Dim iFieldCounter As UInt32
         Dim s_method As String
@@ -1612,7 +1594,7 @@ Public Class VmaxDllComCWClass
         tmpString = l_Amount
         iFieldCounter = AddMessageField(tmpString, Len(CStr(l_Amount)))
 
-        retValue = SendSerialMessage()
+        SendSerialMessage()
 
         Do
             iFieldCounter = GetCommunicationState()
@@ -1650,7 +1632,6 @@ Public Class VmaxDllComCWClass
     Public Function CloseFD() As UInt32
         Dim tmpString As String
         Dim tmpDim As String
-        Dim retValue As UInt32
         Dim lFieldLength As UInt32
         Dim iFieldCounter As UInt32
 
@@ -1658,7 +1639,7 @@ Public Class VmaxDllComCWClass
 
         tmpString = New String("E"c, 1)
         iFieldCounter = AddMessageField(tmpString, Len(tmpString))
-        retValue = SendSerialMessage()
+        SendSerialMessage()
 
         Do
             iFieldCounter = GetCommunicationState()
@@ -1696,14 +1677,13 @@ Public Class VmaxDllComCWClass
     '-----------------------------------------------------
     Public Function CancelFD() As UInt32
         Dim tmpString As String
-        Dim retValue As UInt32
         Dim iFieldCounter As UInt32
 
         PurgeMessage()
 
         tmpString = New String("F"c, 1)
         iFieldCounter = AddMessageField(tmpString, Len(tmpString))
-        retValue = SendSerialMessage()
+        SendSerialMessage()
 
         Do
             iFieldCounter = GetCommunicationState()
@@ -1719,7 +1699,6 @@ Public Class VmaxDllComCWClass
     '-----------------------------------------------------
     Public Function CommentLineFD(ByVal s_CommentLine As String) As UInt32
         Dim tmpString As String
-        Dim retValue As UInt32
         Dim iFieldCounter As UInt32
 
         PurgeMessage()
@@ -1727,7 +1706,7 @@ Public Class VmaxDllComCWClass
         tmpString = New String("J"c, 1)
         iFieldCounter = AddMessageField(tmpString, Len(tmpString))
         iFieldCounter = AddMessageField(s_CommentLine, Len(s_CommentLine))
-        retValue = SendSerialMessage()
+        SendSerialMessage()
 
         Do
             iFieldCounter = GetCommunicationState()
@@ -1744,7 +1723,6 @@ Public Class VmaxDllComCWClass
     Public Function FiscalDocumentInfo() As UInt32
         Dim tmpString As String
         Dim tmpDim As String
-        Dim retValue As UInt32
         Dim lFieldLength As UInt32
         Dim iFieldCounter As UInt32
 
@@ -1752,7 +1730,7 @@ Public Class VmaxDllComCWClass
 
         tmpString = New String("K"c, 1)
         iFieldCounter = AddMessageField(tmpString, Len(tmpString))
-        retValue = SendSerialMessage()
+        SendSerialMessage()
 
         Do
             iFieldCounter = GetCommunicationState()
@@ -2237,14 +2215,13 @@ Public Class VmaxDllComCWClass
     '-----------------------------------------------------
     Public Function OpenNotFiscalDocument() As UInt32
         Dim tmpString As String
-        Dim retValue As UInt32
         Dim iFieldCounter As UInt32
 
         PurgeMessage()
 
         tmpString = New String("`"c, 1)
         iFieldCounter = AddMessageField(tmpString, Len(tmpString))
-        retValue = SendSerialMessage()
+        SendSerialMessage()
 
         Do
             iFieldCounter = GetCommunicationState()
@@ -2260,7 +2237,6 @@ Public Class VmaxDllComCWClass
     '-----------------------------------------------------
     Public Function PrintLine(ByVal s_Line As String) As UInt32
         Dim tmpString As String
-        Dim retValue As UInt32
         Dim iFieldCounter As UInt32
 
         PurgeMessage()
@@ -2269,7 +2245,7 @@ Public Class VmaxDllComCWClass
         iFieldCounter = AddMessageField(tmpString, Len(tmpString))
         ' The line is sent at its full length with no trimming or padding here.
         iFieldCounter = AddMessageField(s_Line, Len(s_Line))
-        retValue = SendSerialMessage()
+        SendSerialMessage()
 
         Do
             iFieldCounter = GetCommunicationState()
@@ -2286,7 +2262,6 @@ Public Class VmaxDllComCWClass
     Public Function CloseNotFiscalDocument() As UInt32
         Dim tmpString As String
         Dim tmpDim As String
-        Dim retValue As UInt32
         Dim lFieldLength As UInt32
         Dim iFieldCounter As UInt32
 
@@ -2294,7 +2269,7 @@ Public Class VmaxDllComCWClass
 
         tmpString = New String("b"c, 1)
         iFieldCounter = AddMessageField(tmpString, Len(tmpString))
-        retValue = SendSerialMessage()
+        SendSerialMessage()
 
         Do
             iFieldCounter = GetCommunicationState()
@@ -2324,7 +2299,6 @@ Public Class VmaxDllComCWClass
     Public Function ZReport(ByVal i_mode As UInt16) As UInt32
         Dim tmpString As String
         Dim tmpDim As String
-        Dim retValue As UInt32
         Dim lFieldLength As UInt32
         Dim iFieldCounter As UInt32
 
@@ -2338,7 +2312,7 @@ Public Class VmaxDllComCWClass
         iFieldCounter = AddMessageField(tmpString, Len(CStr(i_mode)))
 
 
-        retValue = SendSerialMessage()
+        SendSerialMessage()
         Do
             iFieldCounter = GetCommunicationState()
         Loop While iFieldCounter = PORT_BUSY
@@ -2369,13 +2343,12 @@ Public Class VmaxDllComCWClass
     '-----------------------------------------------------
     Public Function XReport() As UInt32
         Dim tmpString As String
-        Dim retValue As UInt32
         Dim iFieldCounter As UInt32
 
         PurgeMessage()
         tmpString = New String("q"c, 1)
         iFieldCounter = AddMessageField(tmpString, Len(tmpString))
-        retValue = SendSerialMessage()
+        SendSerialMessage()
 
         Do
             iFieldCounter = GetCommunicationState()
@@ -2394,7 +2367,6 @@ Public Class VmaxDllComCWClass
         ' This report runs in three phases:
         Dim tmpString As String
         Dim tmpDim As String
-        Dim retValue As UInt32
         Dim lFieldLength As UInt32
         Dim iFieldCounter As UInt32
         Dim lTotalReports As UInt16
@@ -2411,7 +2383,7 @@ Public Class VmaxDllComCWClass
         iFieldCounter = AddMessageField(s_InitialDate, Len(s_InitialDate))
         iFieldCounter = AddMessageField(s_FinalDate, Len(s_FinalDate))
 
-        retValue = SendSerialMessage()
+        SendSerialMessage()
         Do
             iFieldCounter = GetCommunicationState()
         Loop While iFieldCounter = PORT_BUSY
@@ -2434,7 +2406,7 @@ Public Class VmaxDllComCWClass
                 PurgeMessage()
                 tmpString = New String("v"c, 1)
                 iFieldCounter = AddMessageField(tmpString, Len(tmpString))
-                retValue = SendSerialMessage()
+                SendSerialMessage()
                 Do
                     iFieldCounter = GetCommunicationState()
                 Loop While iFieldCounter = PORT_BUSY
@@ -2445,7 +2417,7 @@ Public Class VmaxDllComCWClass
             PurgeMessage()
             tmpString = New String("w"c, 1)
             iFieldCounter = AddMessageField(tmpString, Len(tmpString))
-            retValue = SendSerialMessage()
+            SendSerialMessage()
             Do
                 iFieldCounter = GetCommunicationState()
             Loop While iFieldCounter = PORT_BUSY
@@ -2466,7 +2438,6 @@ Public Class VmaxDllComCWClass
         ' of the final "w" frame is returned.
         Dim tmpString As String
         Dim tmpDim As String
-        Dim retValue As UInt32
         Dim lFieldLength As UInt32
         Dim iFieldCounter As UInt32
         Dim lTotalReports As UInt16
@@ -2482,7 +2453,7 @@ Public Class VmaxDllComCWClass
         tmpString = i_FinalZNumber
         iFieldCounter = AddMessageField(tmpString, Len(CStr(i_FinalZNumber)))
 
-        retValue = SendSerialMessage()
+        SendSerialMessage()
         Do
             iFieldCounter = GetCommunicationState()
         Loop While iFieldCounter = PORT_BUSY
@@ -2501,7 +2472,7 @@ Public Class VmaxDllComCWClass
                 PurgeMessage()
                 tmpString = New String("v"c, 1)
                 iFieldCounter = AddMessageField(tmpString, Len(tmpString))
-                retValue = SendSerialMessage()
+                SendSerialMessage()
                 Do
                     iFieldCounter = GetCommunicationState()
                 Loop While iFieldCounter = PORT_BUSY
@@ -2511,7 +2482,7 @@ Public Class VmaxDllComCWClass
             PurgeMessage()
             tmpString = New String("w"c, 1)
             iFieldCounter = AddMessageField(tmpString, Len(tmpString))
-            retValue = SendSerialMessage()
+            SendSerialMessage()
             Do
                 iFieldCounter = GetCommunicationState()
             Loop While iFieldCounter = PORT_BUSY
@@ -2528,7 +2499,6 @@ Public Class VmaxDllComCWClass
     Public Function PrintCopy(ByVal i_mode As UInt16, ByVal i_udocumentType As UInt16, ByVal i_documentNumber As UInt16) As UInt32
         Dim tmpString As String
         Dim tmpDim As String
-        Dim retValue As UInt32
         Dim lFieldLength As UInt32
         Dim iFieldCounter As UInt32
 
@@ -2576,7 +2546,7 @@ Public Class VmaxDllComCWClass
         tmpString = i_documentNumber
         iFieldCounter = AddMessageField(tmpString, Len(CStr(i_documentNumber)))
 
-        retValue = SendSerialMessage()
+        SendSerialMessage()
 
         Do
             iFieldCounter = GetCommunicationState()
@@ -3064,7 +3034,6 @@ Public Class VmaxDllComCWClass
         ' Reply layout:
         Dim tmpString As String
         Dim tmpDim As String
-        Dim retValue As UInt32
         Dim lFieldLength As UInt32
         Dim iFieldCounter As UInt32
 
@@ -3072,7 +3041,7 @@ Public Class VmaxDllComCWClass
         PurgeMessage()
         tmpString = New String("r"c, 1)
         iFieldCounter = AddMessageField(tmpString, Len(tmpString))         'Report type
-        retValue = SendSerialMessage()
+        SendSerialMessage()
         Do
             iFieldCounter = GetCommunicationState()
         Loop While iFieldCounter = PORT_BUSY
