@@ -280,7 +280,7 @@ Public Class VmaxDllComCWClass
     'OPTIONAL FUNCTIONS
     '-------------------------------------------------------------------------
     Private Declare Function GetSentFrame Lib "vmax2fpi.dll" Alias "GetSentFrame" (ByVal sSentBuffer As String, ByRef lBufferLength As UInt32) As UInt32
-    Private Declare Function GetReceivedFrame Lib "vmax2fpi.dll" Alias "GetReceivedFrame" (ByVal sSentBuffer As String, ByRef lBufferLength As UInt32) As UInt32
+    Private Declare Function GetReceivedFrame Lib "vmax2fpi.dll" Alias "GetReceivedFrame" (ByVal sReceivedBuffer As String, ByRef lBufferLength As UInt32) As UInt32
     ''' <summary>
     ''' The result is written into szOutString, so the caller must pass a buffer already sized to
     ''' hold it.
@@ -1209,7 +1209,6 @@ Public Class VmaxDllComCWClass
 
         If iFieldCounter = SUCCESS Then
 
-            ' Reply layout:
             tmpDim = Space(200)
             iFieldCounter = GetMessageField(tmpDim, lFieldLength, 1)
             If lFieldLength > 0 Then
@@ -1740,7 +1739,6 @@ Public Class VmaxDllComCWClass
 
         If iFieldCounter = SUCCESS Then
 
-            ' Reply layout:
             tmpDim = Space(200)
             iFieldCounter = GetMessageField(tmpDim, lFieldLength, 1)
             If lFieldLength > 0 Then
@@ -2364,7 +2362,6 @@ Public Class VmaxDllComCWClass
     '-----------------------------------------------------
     Public Function FiscalMemoryReportByDate(ByVal s_InitialDate As String,
                                               ByVal s_FinalDate As String) As UInt32
-        ' This report runs in three phases:
         Dim tmpString As String
         Dim tmpDim As String
         Dim lFieldLength As UInt32
@@ -2533,7 +2530,7 @@ Public Class VmaxDllComCWClass
         End Select
 
         PurgeMessage()
-        tmpString = CStr(Chr(&HA8))
+        tmpString = Chr(&HA8)
         iFieldCounter = AddMessageField(tmpString, Len(tmpString))
 
         tmpString = i_mode
@@ -3031,7 +3028,6 @@ Public Class VmaxDllComCWClass
     'Implementacion del Metodo: Fiscal Period Information 
     '-----------------------------------------------------
     Public Function FiscalPeriodInformation() As UInt32
-        ' Reply layout:
         Dim tmpString As String
         Dim tmpDim As String
         Dim lFieldLength As UInt32
